@@ -40,14 +40,14 @@ Module Module1
             attrib = FileDateTime(CurDir() & "\copy.bat")
             ' Waiting for exit makes copy.bat finish before uninstall.bat starts.
             Shell(CurDir() & "\copy.bat", vbHide, True)
-        Catch e As Exception
+        Catch e As Exception When Not IO.File.Exists(CurDir() & "\copy.bat")
             MsgBox(CurDir() & " copy.bat missing")
         End Try
         'check for uninstall batch file
         Try
             attrib = FileDateTime(CurDir() & "\uninstall.bat")
             Shell(CurDir() & "\uninstall.bat", vbHide, True)
-        Catch e As Exception
+        Catch e As Exception When Not IO.File.Exists(CurDir() & "\uninstall.bat")
             MsgBox(CurDir() & " uninstall.bat missing")
         End Try
         'delete 'touch utility v3.2w from start menu

@@ -41,7 +41,7 @@ Public Class MainTests
     End Sub
 
     <Fact>
-    Sub AMissingCopyBatIsNamedInABoxAndTheRunGoesOn()
+    Sub AMissingCopyBatIsNamedInABoxAndOneThatCannotStartStopsTheRun()
         Dim dir = Media()
         File.Delete(Path.Combine(dir, "copy.bat"))
         ' xdotool answers the box; one that never comes fails the test instead of hanging it.
@@ -49,6 +49,11 @@ Public Class MainTests
         Assert.StartsWith("uninstall.bat" & vbLf, Run(dir))
         box.WaitForExit()
         Assert.Equal(0, box.ExitCode)
+        ' A copy.bat that is there but cannot be started is not called missing, and uninstall.bat does not run.
+        dir = Media()
+        Process.Start("chmod", {"-x", Path.Combine(dir, "copy.bat")}).WaitForExit()
+        File.WriteAllText(Path.Combine(dir, "media.log"), "")
+        Assert.Equal("", Run(dir))
     End Sub
 
     <Fact>
