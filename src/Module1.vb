@@ -93,13 +93,10 @@ Module Module1
     End Sub
     Function GetUser()
         Dim s As String = New String(" ", 25)
-        Dim retval As Integer
-        Dim User As String
-        retval = GetUserName(s, 25)
+        GetUserName(s, 25)
         ' GetUserName writes the name followed by a null character into the 25-character buffer,
         ' and only the text before that null is kept.
-        User = Left(s, InStr(s, Chr(0)) - 1)
-        Return User
+        Return Left(s, InStr(s, Chr(0)) - 1)
     End Function
     Declare Function GetUserName Lib "advapi32.dll" Alias _
         "GetUserNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) _
